@@ -36,7 +36,8 @@ Module CxStat
 
     'send a write command: 0 on failure, non-zero on success
     Public Function SetCommand(ByVal port As Integer, ByVal command As String, ByVal commandLength As Integer) As Integer
-        Dim data As String = Mid(Left(command, commandLength), 33)
+        command = Left(command, commandLength)
+        Dim data As String = Mid(command, 33)
         If port <> PrinterPort OrElse Not IsPrintPosCommand(command, "MNT_WT") Then Return 0
         If Val(Mid(command, 25, 8)) <> Len(data) OrElse Not data Like "PPA[+-]###" & Chr(13) Then Return 0
         PrintPosAdjust = CInt(Mid(data, 4, 4))
