@@ -42,10 +42,10 @@ Module Module2
         Dim s_fw As String
         Dim s_serial As String = New String(Chr(0), 255) 'temp string space
         Dim f1 As Short
-        Dim function_ouput As Boolean 'output variable
+        Dim function_output As Boolean 'output variable
         Dim fwver As String 'function input variable
 
-        function_ouput = False 'assume no change
+        function_output = False 'assume no change
         f1 = 0 'assume error
 
         'read serial number
@@ -107,11 +107,11 @@ Module Module2
         ' f1 has three states: 0 rejects, 1 means the firmware still has to decide, and only 2
         ' returns True.
         If f1 = 2 Then
-            function_ouput = True
+            function_output = True
         Else
-            function_ouput = False
+            function_output = False
         End If
-        Return function_ouput 'output
+        Return function_output 'output
     End Function
 
     'set print position adjust parameter
