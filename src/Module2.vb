@@ -186,7 +186,7 @@ Module Module2
         ss = PRINTER_MNTR_PrintPosAdj()
 
         If Left(ss, 3) = "PPA" Then
-            ppos = CSng(Val(Mid(ss, 4, 4)))
+            ppos = Val(Mid(ss, 4, 4))
             ' The read-back must match the written dots exactly, so a value the printer did not
             ' store is reported as a failure.
             If ppos <> i Then
