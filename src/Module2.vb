@@ -117,7 +117,6 @@ Module Module2
     'set print position adjust parameter
     'input : 'T' = enable
     Public Function CHANGE_PRINT_POS_ADJUST(ByRef flag As Boolean) As Boolean
-        Dim rtnval As Integer
         Dim i As Short
         Dim ss As String = New String(Chr(0), 255)
         Dim fwver As String
@@ -131,7 +130,7 @@ Module Module2
         End If
 
         'read FW version
-        rtnval = CxStat.CvGetVersion(GetCvPort.CvPort, ss)
+        CxStat.CvGetVersion(GetCvPort.CvPort, ss)
 
         'Check DS40 existing
         fwver = Left(ss, Len(FIRMVER_MP))
@@ -157,7 +156,6 @@ Module Module2
 
         'read printer print position
         ss = PRINTER_MNTR_PrintPosAdj()
-        rtnval = Len(ss)
 
         ' At 300 dpi a reply of "PPA+024" is 24 dots, which is 2.032 mm, rounded to 2.0 mm, minus
         ' 1 mm gives 1.0 mm, and that is written back as 12 dots.
