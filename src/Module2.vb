@@ -43,7 +43,6 @@ Module Module2
         Dim s_serial As String = New String(Chr(0), 255) 'temp string space
         Dim f1 As Short
         Dim function_output As Boolean 'output variable
-        Dim fwver As String 'function input variable
 
         function_output = False 'assume no change
         f1 = 0 'assume error
@@ -73,10 +72,9 @@ Module Module2
 
         'read FW version
         If f1 = 1 Then
-            fwver = pver 'sent version string to function
             ' Only the first 10 characters are compared, so the trailing "A" and spaces of the
             ' constants are ignored.
-            s_fw = Left(fwver, FIRMVER_LEN)
+            s_fw = Left(pver, FIRMVER_LEN)
 
             Select Case s_fw
                 Case Left(FIRMVER_0101, FIRMVER_LEN)
@@ -87,7 +85,7 @@ Module Module2
 
                 Case Else
                     'Read core version
-                    s_fw = Left(fwver, Len(FIRMVER_MP))
+                    s_fw = Left(pver, Len(FIRMVER_MP))
                     ' Any other "DS40 " firmware gives False here; only CX_PP and CX_CS cores give
                     ' True.
                     Select Case s_fw
